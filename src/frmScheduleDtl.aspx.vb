@@ -198,7 +198,7 @@ Public Class form_SMS_frmScheduleDtl
                     Exit For
                 End If
             Next
-            lblMsgHeader.Text = ddlSender.Items(i).Text
+            lblMsgHeader.Text = ddlSender.Items(i).Text & ":"
 
             arrMsg = dtb.Rows(0)("msg").ToString.Split(sep, System.StringSplitOptions.RemoveEmptyEntries)
             strMsg = ""
