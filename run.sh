@@ -51,5 +51,5 @@ echo "The page: $page"
 
 if [ "${1:-}" = test ]; then
   dotnet build tests/Tests.vbproj -nologo -v q
-  mono ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe tests/bin/Debug/net48/Tests.dll -parallel none
+  mono "${NUGET_PACKAGES:-$HOME/.nuget/packages}"/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe tests/bin/Debug/net48/Tests.dll -parallel none
 fi
