@@ -5,9 +5,9 @@ Public Class PageTests
     Private Shared ReadOnly Future As String = Date.Today.AddDays(30).ToString("yyyy-MM-dd")
     Private Shared ReadOnly Planned As String = Future & " 10:30:00 AM"
 
-    Private Shared Function Rows(ByVal sql As String, ByVal scheduleId As String) As DataTable
+    Private Shared Function Rows(ByVal sql As String, ByVal value As String) As DataTable
         Dim dt As New DataTable
-        Call New cCommon().execReader(sql, New Hashtable From {{"?ScheduleId", scheduleId}}, dt)
+        Call New cCommon().execReader(sql, New Hashtable From {{"?value", value}}, dt)
         Return dt
     End Function
 
@@ -21,15 +21,14 @@ Public Class PageTests
         Return page
     End Function
 
-    ' A new schedule saved by the page with the second sender, two numbers and one planned date/time.
-    Private Shared Function SavedSchedule(ByRef id As String) As String
-        Dim name = "test " & Guid.NewGuid().ToString()
+    ' The id of a new schedule saved by the page with the second sender, two numbers and one date/time.
+    Private Shared Function SavedSchedule(Optional ByVal name As String = "") As String
+        name &= Guid.NewGuid().ToString()
         Dim page = AddNumber(AddNumber(AddDate(New Browser(NewPage), Future), "111"), "222")
         page.Post("ddlSender", "ddlSender=2")
         page.Post("btnSend", "txtScheduleName=" & name, "txtMsg=Hi")
         Assert.Equal("Message has been successfully saved and queuing to send as planned.", page.Text("lblSuccessMsg"))
-        id = Rows("select Id from tpsms.schedule where ScheduleName=?ScheduleId", name).Rows(0)(0).ToString()
-        Return name
+        Return Rows("select Id from tpsms.schedule where ScheduleName=?value", name).Rows(0)(0).ToString()
     End Function
 
     Private Shared Function EditPage(ByVal id As String) As Browser
@@ -53,9 +52,8 @@ Public Class PageTests
 
     <Fact>
     Public Sub SavesNewScheduleAsOneRowPerDateAndNumber()
-        Dim id As String = Nothing
-        Dim name = SavedSchedule(id)
-        Dim sms = Rows("select Recipient, Msg, `Type`, MsgType, SenderId, PlanSendDate, IsSend from tpsms.sms where ScheduleId=?ScheduleId order by Recipient", id)
+        Dim id = SavedSchedule()
+        Dim sms = Rows("select Recipient, Msg, `Type`, MsgType, SenderId, PlanSendDate, IsSend from tpsms.sms where ScheduleId=?value order by Recipient", id)
         Assert.Equal({"62111", "62222"}, sms.Rows.Cast(Of DataRow).Select(Function(r) r("Recipient").ToString()))
         For Each row As DataRow In sms.Rows
             Assert.Equal("PROMO:Hi", row("Msg"))
@@ -67,11 +65,9 @@ Public Class PageTests
 
     <Fact>
     Public Sub OpensScheduleForEditing()
-        Dim id As String = Nothing
-        Dim name = SavedSchedule(id)
-        Dim page = EditPage(id)
+        Dim page = EditPage(SavedSchedule("edit "))
         Assert.Equal("", page.Text("lblErrMsg"))
-        Assert.Contains("value=""" & name & """ maxlength=""100"" readonly=""ReadOnly""", page.Html)
+        Assert.Matches("value=""edit [-0-9a-f]+"" maxlength=""100"" readonly=""ReadOnly""", page.Html)
         Assert.Contains("<option selected=""selected"" value=""2"">PROMO</option>", page.Html)
         Assert.Matches("id=""txtMsg""[^>]*>\s*Hi</textarea>", page.Html)
         Assert.Equal({"62111", "62222"}, page.Items("lstContactList"))
@@ -81,23 +77,21 @@ Public Class PageTests
 
     <Fact>
     Public Sub EditedScheduleSavedUnchangedKeepsItsMessage()
-        Dim id As String = Nothing
-        SavedSchedule(id)
+        Dim id = SavedSchedule()
         Dim page = EditPage(id)
         page.Post("btnSend")
         Assert.Equal("Message has been successfully saved and queuing to send as planned.", page.Text("lblSuccessMsg"))
-        Assert.Equal({"PROMO:Hi"}, Rows("select distinct Msg from tpsms.sms where ScheduleId=?ScheduleId", id).Rows.Cast(Of DataRow).Select(Function(r) r("Msg")))
+        Assert.Equal({"PROMO:Hi"}, Rows("select distinct Msg from tpsms.sms where ScheduleId=?value", id).Rows.Cast(Of DataRow).Select(Function(r) r("Msg")))
         Assert.Matches("id=""txtMsg""[^>]*>\s*Hi</textarea>", EditPage(id).Html)
     End Sub
 
     <Fact>
     Public Sub EditReplacesRemovedDateAndMessage()
-        Dim id As String = Nothing
-        SavedSchedule(id)
+        Dim id = SavedSchedule()
         Dim page = AddDate(EditPage(id), Future, "11")
         page.Post("btnRemPlSch", "lstSchedule=" & Planned)
         page.Post("btnSend", "txtMsg=Bye")
-        Dim sms = Rows("select Msg, PlanSendDate from tpsms.sms where ScheduleId=?ScheduleId", id)
+        Dim sms = Rows("select Msg, PlanSendDate from tpsms.sms where ScheduleId=?value", id)
         Assert.Equal(2, sms.Rows.Count)
         For Each row As DataRow In sms.Rows
             Assert.Equal("PROMO:Bye", row("Msg"))
@@ -107,14 +101,13 @@ Public Class PageTests
 
     <Fact>
     Public Sub RemovingEveryDateDeletesUnsentRows()
-        Dim id As String = Nothing
-        SavedSchedule(id)
+        Dim id = SavedSchedule()
         Dim page = EditPage(id)
         page.Post("btnRemPlSch", "lstSchedule=" & Planned)
         Assert.Contains("value=""Delete"" id=""btnSend""", page.Html)
         page.Post("btnSend")
         Assert.Equal("All Planned Schedule Date Time has been successfully removed.", page.Text("lblSuccessMsg"))
-        Assert.Equal(0, Rows("select smsid from tpsms.sms where ScheduleId=?ScheduleId", id).Rows.Count)
+        Assert.Equal(0, Rows("select smsid from tpsms.sms where ScheduleId=?value", id).Rows.Count)
     End Sub
 
     <Fact>
@@ -189,7 +182,7 @@ Public Class PageTests
         AddDate(page, Future)
         page.Post("btnSend", "txtMsg=" & ChrW(&H4F60))
         Assert.Equal("Message contain unicode.Please select the Message Type to UniCode.", page.Text("lblErrMsg"))
-        Assert.Equal(0, Rows("select Id from tpsms.schedule where ScheduleName=?ScheduleId", "refused").Rows.Count)
+        Assert.Equal(0, Rows("select Id from tpsms.schedule where ScheduleName=?value", "refused").Rows.Count)
     End Sub
 
     <Fact>
@@ -220,8 +213,7 @@ Public Class PageTests
         Dim page As New Browser(NewPage)
         page.Post("btnBck")
         Assert.Equal("/frmSchedule.aspx", New Uri(New Uri(Browser.Page), page.Location).AbsolutePath)
-        Dim id As String = Nothing
-        SavedSchedule(id)
+        Dim id = SavedSchedule()
         page = EditPage(id)
         page.Post("LinkButton1")
         Assert.Contains("window.open( 'frmHistoryHist.aspx?strScheduleId=" & id & "'", page.Html)
