@@ -48,7 +48,7 @@ Public Class Browser
         End Using
     End Sub
 
-    ' The text of the element with this id, or the texts of a list's options.
+    ' The text of the element with this id; Items: the texts of a list's options.
     Public Function Text(ByVal id As String) As String
         Return WebUtility.HtmlDecode(Regex.Match(Html, "id=""" & id & """[^>]*>([^<]*)<").Groups(1).Value)
     End Function
