@@ -4,6 +4,9 @@ Public Class PageTests
     Private Const NewPage As String = "?Type=0&PlandSendDate=&ScheduleId="
     Private Shared ReadOnly Future As String = Date.Today.AddDays(30).ToString("yyyy-MM-dd")
     Private Shared ReadOnly Planned As String = Future & " 10:30:00 AM"
+    ' The address book's basket: Session("ID") is empty without a login, and under Mono the Windows
+    ' path is a file name in the web server's working directory.
+    Private Const Basket As String = "/tmp/tpsms-web/C:\WINDOWS\Temp\-MyBasket.xml"
 
     Private Shared Function Rows(ByVal sql As String, ByVal value As String) As DataTable
         Dim dt As New DataTable
@@ -142,15 +145,12 @@ Public Class PageTests
     Public Sub TakesNumbersFromTheAddressBookBasket()
         Dim group = Guid.NewGuid().ToString().Substring(0, 8)
         Call New cCommon().execNonQuery("insert into tpsms.contactdetails(RecipientId,GroupId,ContactNo)values('R1',?GroupId,'60111/60222')", New Hashtable From {{"?GroupId", group}})
-        ' Session("ID") is empty without a login, and under Mono the Windows path is a file name in
-        ' the web server's working directory.
-        Dim basket = "/tmp/tpsms-web/C:\WINDOWS\Temp\-MyBasket.xml"
-        IO.File.WriteAllText(basket, "<Basket><Item><RecipientId>R1</RecipientId><GroupId>" & group & "</GroupId></Item></Basket>")
+        IO.File.WriteAllText(Basket, "<Basket><Item><RecipientId>R1</RecipientId><GroupId>" & group & "</GroupId></Item></Basket>")
         Dim page As New Browser(NewPage)
         page.Post("radMsgType$0")
         Assert.Equal({"60111", "60222"}, page.Items("lstContactList"))
         Assert.Equal("Total Contact: 2", page.Text("lblCountList"))
-        Assert.False(IO.File.Exists(basket))
+        Assert.False(IO.File.Exists(Basket))
     End Sub
 
     <Fact>
@@ -190,7 +190,7 @@ Public Class PageTests
         Dim group = Guid.NewGuid().ToString().Substring(0, 8)
         Call New cCommon().execNonQuery("insert into tpsms.contactdetails(RecipientId,GroupId,ContactNo)values('R2',?GroupId,'62111')", New Hashtable From {{"?GroupId", group}})
         Dim page = AddNumber(AddDate(New Browser(NewPage), Future), "111")
-        IO.File.WriteAllText("/tmp/tpsms-web/C:\WINDOWS\Temp\-MyBasket.xml", "<Basket><Item><RecipientId>R2</RecipientId><GroupId>" & group & "</GroupId></Item></Basket>")
+        IO.File.WriteAllText(Basket, "<Basket><Item><RecipientId>R2</RecipientId><GroupId>" & group & "</GroupId></Item></Basket>")
         page.Post("btnSend", "txtScheduleName=refused", "txtMsg=Hi")
         Assert.Equal("Duplicate Contact No Found.Please remove: 62111", page.Text("lblErrMsg"))
     End Sub
