@@ -166,6 +166,7 @@ Public Class form_SMS_frmScheduleDtl
             HiddenField2.Value = TYPE_EDIT
         Else
             HiddenField2.Value = TYPE_NEW
+            Call ddlSender_SelectedIndexChanged(ddlSender, EventArgs.Empty)
         End If
     End Sub
     Private Sub populateDtlForTypeEdit(ByVal strPlandSendDate As String, ByVal vstrScheduleId As String)
@@ -198,7 +199,7 @@ Public Class form_SMS_frmScheduleDtl
                     Exit For
                 End If
             Next
-            lblMsgHeader.Text = ddlSender.Items(i).Text & ":"
+            lblMsgHeader.Text = ddlSender.SelectedItem.Text & ":"
 
             arrMsg = dtb.Rows(0)("msg").ToString.Split(sep, System.StringSplitOptions.RemoveEmptyEntries)
             strMsg = ""
@@ -581,9 +582,9 @@ Public Class form_SMS_frmScheduleDtl
                         Else
                             strScheduleNotId = strScheduleNotId & ",'" & dtmPlanSend.ToString("yyyy-MM-dd HH:mm:ss") & "'"
                         End If
-                        If Not chkIfFoundPlanSchedule(dtmPlanSend, strScheduleId) Then
+                        For k = 0 To lstContactList.Items.Count - 1
 
-                            For k = 0 To lstContactList.Items.Count - 1
+                            If Not chkIfFoundPlanSchedule(dtmPlanSend, strScheduleId, lstContactList.Items(k).Text) Then
 
                                 htIN.Clear()
                                 vstrMobileNoP1 = lstContactList.Items(k).Text
@@ -606,14 +607,15 @@ Public Class form_SMS_frmScheduleDtl
                                 If i = 0 Then
                                     Throw New Exception("Data insertion failed.Please contact MIS Administrator!")
                                 End If
-                            Next
+                            End If
 
-                        End If
+                        Next
 
                     Next
 
 
                     Call deleteNonSendSchedule(strScheduleId, strScheduleNotId)
+                    Call deleteRemovedRecipients(strScheduleId)
                     Call UpdateForNewMsg(vstrComleteMsg, strScheduleId, strScheduleNotId)
 
                 End If
@@ -678,7 +680,7 @@ Public Class form_SMS_frmScheduleDtl
         Dim i As Integer
         Try
 
-            sqlSelect = "update tpsms.sms set Msg=?Msg where ScheduleId=?ScheduleId and PlanSendDate in (" & vstrScheduleToDelete & ")"
+            sqlSelect = "update tpsms.sms set Msg=?Msg where ScheduleId=?ScheduleId and IsSend=?IsSend and PlanSendDate in (" & vstrScheduleToDelete & ")"
             htSearch.Add("?Msg", vstrMsg)
             htSearch.Add("?ScheduleId", viScheduleId)
             htSearch.Add("?IsSend", 0)
@@ -744,6 +746,32 @@ Public Class form_SMS_frmScheduleDtl
                 End If
             End If
 
+
+        Catch ex As Exception
+            Throw ex
+        End Try
+
+    End Sub
+    Private Sub deleteRemovedRecipients(ByVal viScheduleId As String)
+        Dim sqlSelect As String
+        Dim htSearch As Hashtable = New Hashtable
+        Dim strRecipients As String = ""
+        Dim k As Integer
+
+        Try
+            For k = 0 To lstContactList.Items.Count - 1
+                If k = 0 Then
+                    strRecipients = "?Recipient" & k
+                Else
+                    strRecipients = strRecipients & ",?Recipient" & k
+                End If
+                htSearch.Add("?Recipient" & k, lstContactList.Items(k).Text)
+            Next
+
+            sqlSelect = "delete from tpsms.sms where ScheduleId=?ScheduleId and IsSend=?IsSend and Recipient not in (" & strRecipients & ")"
+            htSearch.Add("?ScheduleId", viScheduleId)
+            htSearch.Add("?IsSend", 0)
+            Common.execNonQuery(sqlSelect, htSearch)
 
         Catch ex As Exception
             Throw ex
@@ -866,7 +894,7 @@ Public Class form_SMS_frmScheduleDtl
 
     End Function
 
-    Private Function chkIfFoundPlanSchedule(ByVal dteSendDateTime As DateTime, ByVal vstrScheduleId As String) As Boolean
+    Private Function chkIfFoundPlanSchedule(ByVal dteSendDateTime As DateTime, ByVal vstrScheduleId As String, Optional ByVal vstrRecipient As String = Nothing) As Boolean
 
 
         Dim sqlSelect As String
@@ -878,6 +906,10 @@ Public Class form_SMS_frmScheduleDtl
             sqlSelect = "SELECT PlanSendDate,Smsid FROM tpsms.sms where PlanSendDate= ?PlanSendDate and ScheduleId=?ScheduleId"
             htSearch.Add("?PlanSendDate", dteSendDateTime.ToString("yyyy-MM-dd HH:mm:ss"))
             htSearch.Add("?ScheduleId", vstrScheduleId)
+            If vstrRecipient IsNot Nothing Then
+                sqlSelect = sqlSelect & " and Recipient=?Recipient"
+                htSearch.Add("?Recipient", vstrRecipient)
+            End If
             Common.execReader(sqlSelect, htSearch, dt)
 
             If dt.Rows.Count > 0 Then
@@ -1141,7 +1173,7 @@ Public Class form_SMS_frmScheduleDtl
             Dim i As Integer
             For i = 0 To vstrMsg.Length - 1
                 uniCodeCheck = System.Text.Encoding.GetEncoding("GB18030")
-                If uniCodeCheck.GetByteCount(vstrMsg(i).ToString) = 2 Then
+                If uniCodeCheck.GetByteCount(vstrMsg(i).ToString) > 1 Then
                     Return True
                 End If
             Next

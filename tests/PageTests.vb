@@ -48,6 +48,7 @@ Public Class PageTests
         Assert.Equal(60, page.Items("ddlMin").Length)
         Assert.Equal({"AM", "PM"}, page.Items("ddlFormat"))
         Assert.Equal("Total Contact: 0", page.Text("lblCountList"))
+        Assert.Equal("INFO:", page.Text("lblMsgHeader"))
         Assert.Equal("", page.Text("lblErrMsg"))
         Assert.DoesNotContain("id=""LinkButton1""", page.Html)
         Assert.Equal("Object reference not set to an instance of an object", New Browser("").Text("lblErrMsg"))
@@ -68,7 +69,8 @@ Public Class PageTests
 
     <Fact>
     Public Sub OpensScheduleForEditing()
-        Dim page = EditPage(SavedSchedule("edit "))
+        Dim id = SavedSchedule("edit ")
+        Dim page = EditPage(id)
         Assert.Equal("", page.Text("lblErrMsg"))
         Assert.Matches("value=""edit [-0-9a-f]+"" maxlength=""100"" readonly=""ReadOnly""", page.Html)
         Assert.Contains("<option selected=""selected"" value=""2"">PROMO</option>", page.Html)
@@ -76,6 +78,11 @@ Public Class PageTests
         Assert.Equal({"62111", "62222"}, page.Items("lstContactList"))
         Assert.Equal({Planned}, page.Items("lstSchedule"))
         Assert.Contains("id=""LinkButton1""", page.Html)
+        ' A sender no longer in the list: the rest of the schedule still opens.
+        Call New cCommon().execNonQuery("update tpsms.sms set SenderId=0 where ScheduleId=?value", New Hashtable From {{"?value", id}})
+        page = EditPage(id)
+        Assert.Equal("", page.Text("lblErrMsg"))
+        Assert.Equal({"62111", "62222"}, page.Items("lstContactList"))
     End Sub
 
     <Fact>
@@ -100,6 +107,18 @@ Public Class PageTests
             Assert.Equal("PROMO:Bye", row("Msg"))
             Assert.Equal(CDate(Future & " 11:30:00 AM"), row("PlanSendDate"))
         Next
+    End Sub
+
+    <Fact>
+    Public Sub EditChangesTheNumbersOfKeptDates()
+        Dim id = SavedSchedule()
+        Call New cCommon().execNonQuery("update tpsms.sms set IsSend=1 where ScheduleId=?value and Recipient='62111'", New Hashtable From {{"?value", id}})
+        Dim page = AddNumber(EditPage(id), "333")
+        page.Post("btnRemove", "lstContactList=62222")
+        page.Post("btnSend", "txtMsg=Bye")
+        Dim sms = Rows("select Recipient, Msg, PlanSendDate from tpsms.sms where ScheduleId=?value order by Recipient", id)
+        Assert.Equal({"62111 PROMO:Hi", "62333 PROMO:Bye"}, sms.Rows.Cast(Of DataRow).Select(Function(r) r("Recipient") & " " & r("Msg")))
+        Assert.Equal(CDate(Planned), sms.Rows(1)("PlanSendDate"))
     End Sub
 
     <Fact>
@@ -180,6 +199,8 @@ Public Class PageTests
         Assert.Equal("2020-01-01 10:30:00 AM is in the past.", page.Text("lblErrMsg"))
         page.Post("btnRemPlSch", "lstSchedule=2020-01-01 10:30:00 AM")
         AddDate(page, Future)
+        page.Post("btnSend", "txtMsg=" & ChrW(&HE01))
+        Assert.Equal("Message contain unicode.Please select the Message Type to UniCode.", page.Text("lblErrMsg"))
         page.Post("btnSend", "txtMsg=" & ChrW(&H4F60))
         Assert.Equal("Message contain unicode.Please select the Message Type to UniCode.", page.Text("lblErrMsg"))
         Assert.Equal(0, Rows("select Id from tpsms.schedule where ScheduleName=?value", "refused").Rows.Count)
