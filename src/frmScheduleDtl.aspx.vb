@@ -545,7 +545,7 @@ Public Class form_SMS_frmScheduleDtl
         Dim htIN As New Hashtable
         Dim vstrMobileNoP1, vstrRecipientId As String
         Dim sSQL As String
-        Dim strScheduleNotId As String = ""
+        Dim strPlanSendDates As String = ""
 
         If Common.Conn.State = ConnectionState.Closed Then Common.Conn.Open()
         Dim myTrans As MySqlClient.MySqlTransaction
@@ -578,9 +578,9 @@ Public Class form_SMS_frmScheduleDtl
                     For l = 0 To lstSchedule.Items.Count - 1
                         dtmPlanSend = lstSchedule.Items(l).Text
                         If l = 0 Then
-                            strScheduleNotId = "'" & dtmPlanSend.ToString("yyyy-MM-dd HH:mm:ss") & "'"
+                            strPlanSendDates = "'" & dtmPlanSend.ToString("yyyy-MM-dd HH:mm:ss") & "'"
                         Else
-                            strScheduleNotId = strScheduleNotId & ",'" & dtmPlanSend.ToString("yyyy-MM-dd HH:mm:ss") & "'"
+                            strPlanSendDates = strPlanSendDates & ",'" & dtmPlanSend.ToString("yyyy-MM-dd HH:mm:ss") & "'"
                         End If
                         For k = 0 To lstContactList.Items.Count - 1
 
@@ -614,9 +614,9 @@ Public Class form_SMS_frmScheduleDtl
                     Next
 
 
-                    Call deleteNonSendSchedule(strScheduleId, strScheduleNotId)
+                    Call deleteNonSendSchedule(strScheduleId, strPlanSendDates)
                     Call deleteRemovedRecipients(strScheduleId)
-                    Call UpdateForNewMsg(vstrComleteMsg, strScheduleId, strScheduleNotId)
+                    Call UpdateForNewMsg(vstrComleteMsg, strScheduleId, strPlanSendDates)
 
                 End If
 
@@ -672,7 +672,7 @@ Public Class form_SMS_frmScheduleDtl
             Common.Conn.Close()
         End Try
     End Sub
-    Private Sub UpdateForNewMsg(ByVal vstrMsg As String, ByVal viScheduleId As String, ByVal vstrScheduleToDelete As String)
+    Private Sub UpdateForNewMsg(ByVal vstrMsg As String, ByVal viScheduleId As String, ByVal vstrPlanSendDates As String)
 
         Dim sqlSelect As String
         Dim htSearch As Hashtable = New Hashtable
@@ -680,7 +680,7 @@ Public Class form_SMS_frmScheduleDtl
         Dim i As Integer
         Try
 
-            sqlSelect = "update tpsms.sms set Msg=?Msg where ScheduleId=?ScheduleId and IsSend=?IsSend and PlanSendDate in (" & vstrScheduleToDelete & ")"
+            sqlSelect = "update tpsms.sms set Msg=?Msg where ScheduleId=?ScheduleId and IsSend=?IsSend and PlanSendDate in (" & vstrPlanSendDates & ")"
             htSearch.Add("?Msg", vstrMsg)
             htSearch.Add("?ScheduleId", viScheduleId)
             htSearch.Add("?IsSend", 0)
@@ -719,7 +719,7 @@ Public Class form_SMS_frmScheduleDtl
         End Try
 
     End Sub
-    Private Sub deleteNonSendSchedule(ByVal viScheduleId As String, ByVal vstrScheduleToDelete As String)
+    Private Sub deleteNonSendSchedule(ByVal viScheduleId As String, ByVal vstrPlanSendDates As String)
         Dim sqlSelect As String
         Dim htSearch As Hashtable = New Hashtable
         Dim dt As New DataTable
@@ -728,13 +728,13 @@ Public Class form_SMS_frmScheduleDtl
         Try
 
 
-            sqlSelect = "select smsid from tpsms.sms where ScheduleId=?ScheduleId and IsSend=?IsSend and PlanSendDate not in (" & vstrScheduleToDelete & ")"
+            sqlSelect = "select smsid from tpsms.sms where ScheduleId=?ScheduleId and IsSend=?IsSend and PlanSendDate not in (" & vstrPlanSendDates & ")"
             htSearch.Add("?ScheduleId", viScheduleId)
             htSearch.Add("?IsSend", 0)
             Common.execReader(sqlSelect, htSearch, dt)
 
             If dt.Rows.Count > 0 Then
-                sqlSelect = "delete from tpsms.sms where ScheduleId=?ScheduleId and IsSend=?IsSend and PlanSendDate not in (" & vstrScheduleToDelete & ")"
+                sqlSelect = "delete from tpsms.sms where ScheduleId=?ScheduleId and IsSend=?IsSend and PlanSendDate not in (" & vstrPlanSendDates & ")"
                 htSearch.Clear()
                 htSearch.Add("?ScheduleId", viScheduleId)
                 htSearch.Add("?IsSend", 0)
