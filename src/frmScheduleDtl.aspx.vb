@@ -543,7 +543,7 @@ Public Class form_SMS_frmScheduleDtl
         Dim k, l, i As Integer
         Dim strScheduleId As String
         Dim htIN As New Hashtable
-        Dim vstrMobileNoP1, vstrRecipientId As String
+        Dim vstrMobileNo, vstrRecipientId As String
         Dim sSQL As String
         Dim strPlanSendDates As String = ""
 
@@ -587,12 +587,12 @@ Public Class form_SMS_frmScheduleDtl
                             If Not chkIfFoundPlanSchedule(dtmPlanSend, strScheduleId, lstContactList.Items(k).Text) Then
 
                                 htIN.Clear()
-                                vstrMobileNoP1 = lstContactList.Items(k).Text
-                                vstrRecipientId = getRecipientId(vstrMobileNoP1)
+                                vstrMobileNo = lstContactList.Items(k).Text
+                                vstrRecipientId = getRecipientId(vstrMobileNo)
 
                                 sSQL = "insert into tpsms.sms(RecipientId,Recipient,Msg, `Type`,MsgType,SenderId,ScheduleId,CreatedDate,PlanSendDate,IsSend,CreatedBy )values(?RecipientId,?Recipient,?Msg,?Type,?MsgType,?SenderId,?ScheduleId,?CreatedDate,?PlanSendDate,?IsSend,?CreatedBy)"
                                 htIN.Add("?RecipientId", vstrRecipientId)
-                                htIN.Add("?Recipient", vstrMobileNoP1)
+                                htIN.Add("?Recipient", vstrMobileNo)
                                 htIN.Add("?Msg", vstrComleteMsg)
                                 htIN.Add("?Type", viType)
                                 htIN.Add("?MsgType", viMsgType)
@@ -628,12 +628,12 @@ Public Class form_SMS_frmScheduleDtl
                     For k = 0 To lstContactList.Items.Count - 1
 
                         htIN.Clear()
-                        vstrMobileNoP1 = lstContactList.Items(k).Text
-                        vstrRecipientId = getRecipientId(vstrMobileNoP1)
+                        vstrMobileNo = lstContactList.Items(k).Text
+                        vstrRecipientId = getRecipientId(vstrMobileNo)
 
                         sSQL = "insert into tpsms.sms(RecipientId,Recipient,Msg, `Type`,MsgType,SenderId,ScheduleId,CreatedDate,PlanSendDate,IsSend,CreatedBy )values(?RecipientId,?Recipient,?Msg,?Type,?MsgType,?SenderId,?ScheduleId,?CreatedDate,?PlanSendDate,?IsSend,?CreatedBy)"
                         htIN.Add("?RecipientId", vstrRecipientId)
-                        htIN.Add("?Recipient", vstrMobileNoP1)
+                        htIN.Add("?Recipient", vstrMobileNo)
                         htIN.Add("?Msg", vstrComleteMsg)
                         htIN.Add("?Type", viType)
                         htIN.Add("?MsgType", viMsgType)
