@@ -229,7 +229,7 @@ Public Class form_SMS_frmScheduleDtl
             Next
 
 
-            dtb2 = getBlastingDAteTime(HiddenField1.Value)
+            dtb2 = getBlastingDateTime(HiddenField1.Value)
 
             If dtb2.Rows.Count > 0 Then
                 hddIfFoundSchDteTime.Value = "1"
@@ -436,7 +436,7 @@ Public Class form_SMS_frmScheduleDtl
             lblMsgLength.Text = "70 characters per SMS."
         End If
     End Sub
-    Private Function getContactNoByREcipientNo(ByVal vstrRecipientId As String, ByVal strGrpId As String) As String
+    Private Function getContactNoByRecipientNo(ByVal vstrRecipientId As String, ByVal strGrpId As String) As String
         Dim htSearch As Hashtable = New Hashtable
         Dim dt As New DataTable
         Dim vstrContactNo As String = ""
@@ -1067,7 +1067,7 @@ Public Class form_SMS_frmScheduleDtl
                 ds.ReadXml(strfilepath)
                 For i = 0 To ds.Tables(0).Rows.Count - 1
 
-                    strRecipient = getContactNoByREcipientNo(ds.Tables(0).Rows(i)("RecipientId"), ds.Tables(0).Rows(i)("GroupId"))
+                    strRecipient = getContactNoByRecipientNo(ds.Tables(0).Rows(i)("RecipientId"), ds.Tables(0).Rows(i)("GroupId"))
                     arrMoblrecpt = strRecipient.Split(sep, System.StringSplitOptions.RemoveEmptyEntries)
 
                     For j = 0 To arrMoblrecpt.Length - 1
@@ -1115,7 +1115,7 @@ Public Class form_SMS_frmScheduleDtl
             Throw ex
         End Try
     End Function
-    Private Function getBlastingDAteTime(ByVal vstrScheduleId As String) As DataTable
+    Private Function getBlastingDateTime(ByVal vstrScheduleId As String) As DataTable
         Dim dt As New DataTable
         Dim htSearch As New Hashtable
 
