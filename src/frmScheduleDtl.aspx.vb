@@ -676,7 +676,6 @@ Public Class form_SMS_frmScheduleDtl
 
         Dim sqlSelect As String
         Dim htSearch As Hashtable = New Hashtable
-        Dim dt As New DataTable
         Dim i As Integer
         Try
 
@@ -700,7 +699,6 @@ Public Class form_SMS_frmScheduleDtl
 
         Dim sqlSelect As String
         Dim htSearch As Hashtable = New Hashtable
-        Dim dt As New DataTable
         Dim i As Integer
         Try
 
