@@ -503,7 +503,7 @@ Public Class form_SMS_frmScheduleDtl
                 Throw New Exception(strFoundSentDateTime)
             End If
             If strDuplicateContactNo <> "" Then
-                Throw New Exception("Duplicate Contact No Found.Please remove: " & strDuplicateContactNo & "")
+                Throw New Exception("Duplicate Contact No Found.Please remove: " & strDuplicateContactNo)
             End If
 
             vstrComleteMsg = getComleteMsg(strMsg)
@@ -1141,8 +1141,7 @@ Public Class form_SMS_frmScheduleDtl
         Dim vstrScheduleId As String
 
         vstrScheduleId = HiddenField1.Value
-        sNewJS = ""
-        vstrURL = "frmHistoryHist.aspx?strScheduleId=" & Server.UrlEncode(vstrScheduleId) & ""
+        vstrURL = "frmHistoryHist.aspx?strScheduleId=" & Server.UrlEncode(vstrScheduleId)
         sNewJS = "<script language='javascript'> window.open( '" & vstrURL & "', '_blank', 'menubar=1,toolbar=0, scrollbars=1, resizable=0,width=750, height=660');</script>"
         Page.ClientScript.RegisterStartupScript(Me.GetType(), "PopupScript", sNewJS)
 
